@@ -17,6 +17,7 @@ Public Class MainWindow
     Public Function SetVariables(Selected, Path)
         AppSelected = Selected
         Launchpath = Path
+        DolphinDebug = False
     End Function
 
     Private Sub LaunchApp(sender As Object, e As RoutedEventArgs)
@@ -96,8 +97,8 @@ Public Class MainWindow
                 My.Computer.FileSystem.DeleteFile("tmp\date.txt")
                 My.Computer.FileSystem.DeleteFile("tmp\app.7z")
             End If
+            My.Computer.FileSystem.DeleteFile("tmp\version.txt")
        End If
-       My.Computer.FileSystem.DeleteFile("tmp\version.txt")
        My.Computer.FileSystem.DeleteDirectory("tmp", FileIO.DeleteDirectoryOption.DeleteAllContents)
     End Sub
     Private Sub ToolboxAboutbox(sender As Object, e As RoutedEventArgs)

@@ -1,0 +1,5 @@
+Public Class AboutBox
+    Private Sub CloseBox(sender As Object, e As RoutedEventArgs)
+        Close()
+    End Sub
+End Class
