@@ -32,18 +32,18 @@ Public Class MainWindow
             windowa.ErrorStringText.Text = ErrorString
             windowa.ShowDialog()
         Else
-            If DolphinDebug = True Then
-                Process.Start(Launchpath, "-d")
-            Else
-                Try
+            Try
+                If DolphinDebug = True Then
+                    Process.Start(Launchpath, "-d")
+                Else
                     Process.Start(Launchpath)
-                Catch ex As Exception
-                    ErrorString = ex.Message
-                    Dim windowa As New ErrorBox
-                    windowa.ErrorStringText.Text = ErrorString
-                    windowa.ShowDialog()
-                End Try
-            End If
+                End If
+            Catch ex As Exception
+                ErrorString = ex.Message
+                Dim windowa As New ErrorBox
+                windowa.ErrorStringText.Text = ErrorString
+                windowa.ShowDialog()
+            End Try
         End If
     End Sub
 
@@ -72,30 +72,36 @@ Public Class MainWindow
             Else
                 NameBlock.Text = "Updating " + AppSelected
                 VersionBlock.Text = "Old Version: " + ApplicationVersion + Environment.NewLine + "New Version: " + TmpVersion
-                My.Computer.Network.DownloadFile("http://downloads.example/libzip/" + AppSelected + "-" + TmpVersion + ".7z", "tmp\app.7z")
-                Dim oProcess As New Process()
-                Dim oStartInfo As New ProcessStartInfo("lib\7z.exe", "x -y tmp\app.7z")
-                oStartInfo.UseShellExecute = False
-                oStartInfo.RedirectStandardOutput = True
-                oStartInfo.RedirectStandardError = True
-                oProcess.StartInfo = oStartInfo
-                oProcess.Start()
-                oProcess.WaitForExit()
-                Dim sOutput As String
-                Using oStreamReader As System.IO.StreamReader = oProcess.StandardOutput
-                    sOutput = oStreamReader.ReadToEnd()
-                End Using
-                Dim sErrorOutput As String
-                Using oStreamReader As System.IO.StreamReader = oProcess.StandardError
-                    sErrorOutput = oStreamReader.ReadToEnd()
-                End Using
-                DescriptionBlock.Text = sOutput + Environment.NewLine + sErrorOutput
-                NameBlock.Text = "Updated " + AppSelected
-                My.Computer.FileSystem.CopyFile("tmp\version.txt", "ver\" + AppSelected + "\version.txt", True)
-                My.Computer.Network.DownloadFile("http://downloads.example/ver/" + AppSelected + "/date.txt", "tmp\date.txt")
-                My.Computer.FileSystem.CopyFile("tmp\date.txt", "ver\" + AppSelected + "\date.txt", True)
-                My.Computer.FileSystem.DeleteFile("tmp\date.txt")
-                My.Computer.FileSystem.DeleteFile("tmp\app.7z")
+                Try
+                    My.Computer.Network.DownloadFile("http://downloads.example/libzip/" + AppSelected + "-" + TmpVersion + ".7z", "tmp\app.7z")
+                    Dim oProcess As New Process()
+                    Dim oStartInfo As New ProcessStartInfo("lib\7z.exe", "x -y tmp\app.7z")
+                    oStartInfo.UseShellExecute = False
+                    oStartInfo.RedirectStandardOutput = True
+                    oStartInfo.RedirectStandardError = True
+                    oProcess.StartInfo = oStartInfo
+                    oProcess.Start()
+                    Dim sErrorOutputTask = oProcess.StandardError.ReadToEndAsync()
+                    Dim sOutput As String
+                    Using oStreamReader As System.IO.StreamReader = oProcess.StandardOutput
+                        sOutput = oStreamReader.ReadToEnd()
+                    End Using
+                    Dim sErrorOutput As String = sErrorOutputTask.Result
+                    oProcess.WaitForExit()
+                    DescriptionBlock.Text = sOutput + Environment.NewLine + sErrorOutput
+                    If oProcess.ExitCode <> 0 Then Throw New Exception("7z failed to unpack " + AppSelected + " (exit code " + oProcess.ExitCode.ToString() + ")." + Environment.NewLine + sErrorOutput)
+                    NameBlock.Text = "Updated " + AppSelected
+                    My.Computer.FileSystem.CopyFile("tmp\version.txt", "ver\" + AppSelected + "\version.txt", True)
+                    My.Computer.Network.DownloadFile("http://downloads.example/ver/" + AppSelected + "/date.txt", "tmp\date.txt")
+                    My.Computer.FileSystem.CopyFile("tmp\date.txt", "ver\" + AppSelected + "\date.txt", True)
+                    My.Computer.FileSystem.DeleteFile("tmp\date.txt")
+                    My.Computer.FileSystem.DeleteFile("tmp\app.7z")
+                Catch ex As Exception
+                    ErrorString = ex.Message
+                    Dim windowa As New ErrorBox
+                    windowa.ErrorStringText.Text = ErrorString
+                    windowa.ShowDialog()
+                End Try
             End If
             My.Computer.FileSystem.DeleteFile("tmp\version.txt")
        End If
