@@ -23,14 +23,14 @@ Public Class MainWindow
     Private Sub LaunchApp(sender As Object, e As RoutedEventArgs)
         If Launchpath Is Nothing Then
             ErrorString = "You didn't select anything, baka."
-            Dim windowa As New ErrorBox
-            windowa.ErrorStringText.Text = ErrorString
-            windowa.ShowDialog()
+            Dim window As New ErrorBox
+            window.ErrorStringText.Text = ErrorString
+            window.ShowDialog()
         ElseIf Not IO.File.Exists(Launchpath) Then
             ErrorString = "Doesn't exist. Try installing it by running UPDATE on the selection."
-            Dim windowa As New ErrorBox
-            windowa.ErrorStringText.Text = ErrorString
-            windowa.ShowDialog()
+            Dim window As New ErrorBox
+            window.ErrorStringText.Text = ErrorString
+            window.ShowDialog()
         Else
             Try
                 If DolphinDebug = True Then
@@ -40,9 +40,9 @@ Public Class MainWindow
                 End If
             Catch ex As Exception
                 ErrorString = ex.Message
-                Dim windowa As New ErrorBox
-                windowa.ErrorStringText.Text = ErrorString
-                windowa.ShowDialog()
+                Dim window As New ErrorBox
+                window.ErrorStringText.Text = ErrorString
+                window.ShowDialog()
             End Try
         End If
     End Sub
@@ -52,23 +52,23 @@ Public Class MainWindow
             My.Computer.Network.DownloadFile("http://downloads.example/ver/" + AppSelected + "/version.txt", "tmp\version.txt")
         Catch ex As Exception
             ErrorString = ex.Message
-            Dim windowa As New ErrorBox
-            windowa.ErrorStringText.Text = ErrorString
-            windowa.ShowDialog()
+            Dim window As New ErrorBox
+            window.ErrorStringText.Text = ErrorString
+            window.ShowDialog()
         End Try
         If Not IO.File.Exists("tmp\version.txt") Then
             ErrorString = "Failed to grab version information. Please try again."
-            Dim windowa As New ErrorBox
-            windowa.ErrorStringText.Text = ErrorString
-            windowa.ShowDialog()
+            Dim window As New ErrorBox
+            window.ErrorStringText.Text = ErrorString
+            window.ShowDialog()
         Else
             Dim TmpVersion = fs.ReadAllText("tmp\version.txt")
             Dim ApplicationVersion = fs.ReadAllText("ver\" + AppSelected + "\version.txt")
             If TmpVersion = ApplicationVersion Then
                 ErrorString = AppSelected + " is already up to date. There is no need to update it." + Environment.NewLine + "Current version: " + ApplicationVersion + Environment.NewLine + "Latest version: " + TmpVersion
-                Dim windowa As New InfoBox
-                windowa.InfoStringText.Text = ErrorString
-                windowa.ShowDialog()
+                Dim window As New InfoBox
+                window.InfoStringText.Text = ErrorString
+                window.ShowDialog()
             Else
                 NameBlock.Text = "Updating " + AppSelected
                 VersionBlock.Text = "Old Version: " + ApplicationVersion + Environment.NewLine + "New Version: " + TmpVersion
@@ -98,9 +98,9 @@ Public Class MainWindow
                     My.Computer.FileSystem.DeleteFile("tmp\app.7z")
                 Catch ex As Exception
                     ErrorString = ex.Message
-                    Dim windowa As New ErrorBox
-                    windowa.ErrorStringText.Text = ErrorString
-                    windowa.ShowDialog()
+                    Dim window As New ErrorBox
+                    window.ErrorStringText.Text = ErrorString
+                    window.ShowDialog()
                 End Try
             End If
             My.Computer.FileSystem.DeleteFile("tmp\version.txt")
