@@ -104,8 +104,8 @@ Public Class MainWindow
                 End Try
             End If
             My.Computer.FileSystem.DeleteFile("tmp\version.txt")
-       End If
-       My.Computer.FileSystem.DeleteDirectory("tmp", FileIO.DeleteDirectoryOption.DeleteAllContents)
+        End If
+        My.Computer.FileSystem.DeleteDirectory("tmp", FileIO.DeleteDirectoryOption.DeleteAllContents)
     End Sub
     Private Sub ToolboxAboutbox(sender As Object, e As RoutedEventArgs)
         Dim window As New AboutBox
